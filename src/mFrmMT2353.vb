@@ -316,7 +316,7 @@ Public Class mFrmMT2353
 
             .CntHP.mcntHP_Init()
             .CntHP.mcntHP_NAME(0) = gHeaderTitle           '画面タイトル
-            .CntHP.mcntHP_NAME(1) = gstrName            'ユーザー名
+            .CntHP.mcntHP_NAME(1) = gstrIni名称            'ユーザー名
             .CntHP.mcntHP_NAME(2) = gstrVER             'バージョン
             .CntHP.mcntHP_NAME(3) = "店舗番号:"
             .CntHP.mcntHP_NAME(4) = Format(gintIni店舗, "####0")    '店舗ｺｰﾄﾞ
@@ -438,6 +438,8 @@ Public Class mFrmMT2353
             ' closes and FormClosed saves settings and releases objects.
             .ShowDialog()
 
+            ' Mono ignores Close on a disabled form, so the shell is enabled for its own close.
+            Me.Enabled = True
             Me.Close()
 
         End With
