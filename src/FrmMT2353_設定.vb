@@ -11,7 +11,7 @@ Public Class FrmMT2353_設定
         Me.Text = "設定　プリンター"
         Me.Font = New Font("IPAGothic", 10)
         Me.ClientSize = New Size(360, 300)
-        Me.StartPosition = FormStartPosition.CenterParent
+        Me.StartPosition = FormStartPosition.CenterScreen
         Me.ShowInTaskbar = False
         Dim btnOK As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .Height = 32}
         AddHandler btnOK.Click, AddressOf subOK

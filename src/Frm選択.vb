@@ -14,7 +14,7 @@ Public MustInherit Class Frm選択
         Me.Text = strTitle
         Me.Font = New Font("IPAGothic", 10)
         Me.ClientSize = New Size(360, 420)
-        Me.StartPosition = FormStartPosition.CenterParent
+        Me.StartPosition = FormStartPosition.CenterScreen
         Me.ShowInTaskbar = False
         Dim btnOK As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .Height = 32, .DialogResult = DialogResult.OK}
         Me.Controls.Add(mlst)

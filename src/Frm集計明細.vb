@@ -78,6 +78,11 @@ Public Class Frm集計明細
     Protected Overrides Sub OnShown(ByVal e As EventArgs)
         MyBase.OnShown(e)
         mlblMsg.Text = "集計中　" & Format(gPara基本(1).lngFrom, "0000/00/00") & "－" & Format(gPara基本(1).lngTo, "0000/00/00")
+        '表示後、ダイアログのメッセージループの中で集計する
+        Me.BeginInvoke(New MethodInvoker(AddressOf sub集計_Run))
+    End Sub
+
+    Private Sub sub集計_Run()
         Me.Refresh()
         gblnCancel = False
         Try
@@ -86,7 +91,7 @@ Public Class Frm集計明細
             gblnCancel = True
             MsgBox("集計できませんでした。" & vbCrLf & ex.Message)
         End Try
-        Me.Close()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     ''' <summary>

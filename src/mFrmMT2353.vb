@@ -496,7 +496,9 @@ Public Class mFrmMT2353
                     End If
                 End With
                 objStreamReader.Close()
-                Me.Close()
+                ' The program ends as on the other start failures; Close on this disabled shell in Load is
+                ' ignored under Mono, and Load would go on without a definition.
+                End
             End Try
 
         Else
@@ -585,7 +587,7 @@ Public Class mFrmMT2353
         'ヘッダー1
         mXml画面定義.Xml帳票ヘッダーA = "Dummy,月,月,月,月,月,月,月,月,月,月,月,月,当月,部門,数量,部門名称,金額,原価率,昨年比,構成比,予算比,,,,,,,,,,,"
         'ヘッダー2
-        mXml画面定義.Xml帳票ヘッダーB = "Dummy,店舗,店舗名称,仕入先,仕入先名称,,,,,,,,,,,,,,,,,,,,,,,,,,,,,"
+        mXml画面定義.Xml帳票ヘッダーB = "Dummy,仕入先,仕入先名称,店舗,店舗名称,,,,,,,,,,,,,,,,,,,,,,,,,,,,,"
         'ヘッダー3
         mXml画面定義.Xml帳票ヘッダーC = "Dummy,原価率,昨年比,構成比,予算比,,,,,,,,,,,,,,,,,,,,,,,,,,,,,,,,,"
         'ヘッダー4

@@ -57,6 +57,9 @@ Public Class mFrmRptPrint
         Try
             Select Case gintPrintType
                 Case 1
+                    'プレビューは用紙の向きを見ないため、横長の用紙にする
+                    mdoc.DefaultPageSettings.Landscape = False
+                    mdoc.DefaultPageSettings.PaperSize = New Printing.PaperSize("A4", 1169, 827)
                     mpvw.Document = mdoc
                     Call subPage_Move(0)
                 Case 2
@@ -64,14 +67,14 @@ Public Class mFrmRptPrint
                     If strPrinter <> "" Then mdoc.PrinterSettings.PrinterName = strPrinter
                     mdoc.PrintController = New Printing.StandardPrintController
                     mdoc.Print()
-                    Me.Close()
+                    Me.DialogResult = DialogResult.OK
                 Case 3
                     Call subPDF_Write(gobjCommDB.mstrCSV_Write_File_Name)
-                    Me.Close()
+                    Me.DialogResult = DialogResult.OK
             End Select
         Catch ex As Exception
             MsgBox(ex.Message)
-            Me.Close()
+            Me.DialogResult = DialogResult.Abort
         End Try
     End Sub
 
@@ -159,10 +162,10 @@ Public Class mFrmRptPrint
         End With
         For intK As Integer = 12 To 0 Step -1
             If gintRbn2_Type = 1 Then
-                Call subText(lstItem, fncColX(intK), 86, Format(gudtDataHani(intK).intDate_E, "0000/00/00"), True)
+                Call subText(lstItem, fncColX(intK), 86, Format(gudtDataHani(intK).intDate_E, "0000/00/00"), True, 6)
             Else
-                Call subText(lstItem, fncColX(intK), 74, Format(gudtDataHani(intK).intDate_S, "0000/00/00"), True)
-                Call subText(lstItem, fncColX(intK), 86, "～" & Format(gudtDataHani(intK).intDate_E, "0000/00/00"), True)
+                Call subText(lstItem, fncColX(intK), 74, Format(gudtDataHani(intK).intDate_S, "0000/00/00"), True, 6)
+                Call subText(lstItem, fncColX(intK), 86, "～" & Format(gudtDataHani(intK).intDate_E, "0000/00/00"), True, 6)
             End If
         Next
         Call subLine(lstItem, 68)
@@ -176,13 +179,19 @@ Public Class mFrmRptPrint
     End Sub
 
     Private Sub mdoc_PrintPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs) Handles mdoc.PrintPage
+        Dim K As Single = 1
+        'プリンターへはポイント単位で描く（Mono は 1/100 インチ単位の文字位置を誤る）。文字の大きさも描画単位で渡す
+        If mdoc.PrintController.IsPreview = False Then
+            e.Graphics.PageUnit = GraphicsUnit.Point
+            K = 0.72
+        End If
         For Each udt As udtItem In mlstPage(mintPrintPage)
             If udt.strText Is Nothing Then
-                e.Graphics.DrawLine(Pens.Black, udt.sngX, udt.sngY, udt.sngX2, udt.sngY)
+                e.Graphics.DrawLine(Pens.Black, udt.sngX * K, udt.sngY * K, udt.sngX2 * K, udt.sngY * K)
             Else
-                Using fnt As New Font("IPAGothic", udt.sngSize), sfm As New StringFormat
+                Using fnt As New Font("IPAGothic", udt.sngSize / 0.72F * K, FontStyle.Regular, GraphicsUnit.World), sfm As New StringFormat
                     If udt.blnRight Then sfm.Alignment = StringAlignment.Far
-                    e.Graphics.DrawString(udt.strText, fnt, Brushes.Black, udt.sngX, udt.sngY, sfm)
+                    e.Graphics.DrawString(udt.strText, fnt, Brushes.Black, udt.sngX * K, udt.sngY * K, sfm)
                 End Using
             End If
         Next
