@@ -54,7 +54,7 @@ Public Module 共通
         Call subDB_Create()
         Dim psi As New ProcessStartInfo("mono", "--debug """ & Path.Combine(mstrBin, "MT2353.Tests.exe") & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = mstrBin}
-        psi.EnvironmentVariables("MT2353_TEST") = mth.DeclaringType.FullName & "|" & strTest
+        psi.EnvironmentVariables("MT2353_TEST") = If(strTest.Contains("|"), strTest, mth.DeclaringType.FullName & "|" & strTest)
         Using prc As Process = Process.Start(psi)
             Dim tsk = prc.StandardOutput.ReadToEndAsync()
             If prc.WaitForExit(240000) = False Then prc.Kill()
@@ -117,11 +117,30 @@ Public Module 共通
         Return Path.Combine(mstrBin, "INI/MT2353_仕入先店舗別仕入推移表.xml")
     End Function
 
-    '画面定義の一行を書き換える（前回の起動が書いたファイル）
+    '画面定義の一行を書き換える（ファイルがなければ初回の起動に書かせる）
     Public Sub subDef(ByVal strElement As String, ByVal strLine As String)
+        If File.Exists(fncDef()) = False Then fnc別プロセス(GetType(開始終了Tests).FullName & "|初回起動で画面定義を書く")
         Dim strXml As String = File.ReadAllText(fncDef(), SJIS)
         strXml = Text.RegularExpressions.Regex.Replace(strXml, "<" & strElement & ">[^<]*<", "<" & strElement & ">" & strLine & "<")
         File.WriteAllText(fncDef(), strXml, SJIS)
+    End Sub
+
+    Public ReadOnly mstrCSV As String = Path.Combine(Path.GetTempPath, "mt2353_test.csv")
+    Private Const 名称 As String = "INSERT INTO SIIRE VALUES (1, 100, '東京商事'), (1, 200, '大阪物産'), (2, 100, '他社仕入');" &
+                                 "INSERT INTO TENPO VALUES (1, 1, '本店', 10), (1, 2, '駅前店', 20), (1, 3, '郊外店', 20);" &
+                                 "INSERT INTO SNAME VALUES (1, 51, 10, '百貨店', '', 0, 0), (1, 51, 20, '路面店', '', 0, 0);"
+
+    '仕入先と店舗、仕入（会社、日付、店舗、仕入先、数量、下代、上代）
+    Public Function fnc仕入(ByVal ParamArray strRow() As String) As String
+        Return 名称 & "INSERT INTO SIRDATA (KAISYA, SIRDATE, TENPO, SIIRE, KOSU, DKEI, UKEI) VALUES (" & String.Join("), (", strRow) & ");"
+    End Function
+
+    '画面の入力を変える
+    Public Sub sub入力(ByVal act As Action(Of Frmプリント範囲))
+        fncUI(Function()
+                  act(gFrmプリント範囲)
+                  Return True
+              End Function)
     End Sub
 
     ''' <summary>
@@ -155,20 +174,19 @@ Public Module 共通
         Return CType(gFrmプリント範囲.Invoke(fnc), T)
     End Function
 
-    '開いているフォーム
+    '開いているフォーム（なければ Nothing）
+    Public Function fncFind(ByVal fnc As Func(Of Form, Boolean)) As Form
+        Try
+            Return Application.OpenForms.Cast(Of Form).ToArray.FirstOrDefault(Function(f) f.IsHandleCreated AndAlso fnc(f))
+        Catch ex As InvalidOperationException
+            Return Nothing
+        End Try
+    End Function
+
+    '開くまで待つ
     Public Function fncForm(ByVal fnc As Func(Of Form, Boolean)) As Form
-        Dim frm As Form = Nothing
-        subWait(Function()
-                    Dim frmAll() As Form = Nothing
-                    Try
-                        frmAll = Application.OpenForms.Cast(Of Form).ToArray
-                    Catch ex As InvalidOperationException
-                        Return False
-                    End Try
-                    frm = frmAll.FirstOrDefault(Function(f) f.IsHandleCreated AndAlso fnc(f))
-                    Return frm IsNot Nothing
-                End Function)
-        Return frm
+        subWait(Function() fncFind(fnc) IsNot Nothing)
+        Return fncFind(fnc)
     End Function
 
     'ファンクションキー（13-24 は Shift+F1-F12）をクリックする
@@ -207,6 +225,34 @@ Public Module 共通
 
     Public Function fncControls(ByVal ctl As Control) As IEnumerable(Of Control)
         Return ctl.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(fncControls(c)))
+    End Function
+
+    ''' <summary>
+    ''' Presses F5-F8 (intKey) and answers its save dialog, if one comes, with strFile; returns the
+    ''' status line once the run has ended (with strEnd or a message of no data, of an input error, of
+    ''' a cancel or of a wrong file type).
+    ''' </summary>
+    Public Function fnc実行(ByVal intKey As Integer, ByVal strFile As String, Optional ByVal strEnd As String = "ＣＳＶファイルの書出しが終了しました。") As String
+        Dim strDone() As String = {strEnd, "該当するデータがありません。", "入力に誤りがあります。修正してください。", "ファイルの書出しを中止しました。", "ファイルの種類が正しくありません。"}
+        Dim frm As Form = Nothing
+        If strFile IsNot Nothing Then File.Delete(strFile)
+        Call subKey(intKey)
+        subWait(Function()
+                    frm = fncFind(Function(f) f.Visible AndAlso f.Text.EndsWith("書出し"))
+                    Return frm IsNot Nothing OrElse strDone.Contains(fncMsg())
+                End Function)
+        If frm IsNot Nothing Then
+            Call subSave(frm.Text, strFile)
+            subWait(Function() strDone.Contains(fncMsg()))
+        End If
+        Return fncMsg()
+    End Function
+
+    'F8 ＣＳＶ：書いた行（書かなければ Nothing）
+    Public Function fncCSV(ByVal strFile As String) As String()
+        Call fnc実行(8, strFile)
+        If File.Exists(strFile) = False Then Return Nothing
+        Return File.ReadAllLines(strFile, SJIS)
     End Function
 
     'F1 終了、プログラムの終わりを待つ
