@@ -74,12 +74,8 @@ Public Class Frm店舗選択
     End Sub
 
     Protected Overrides Sub subSEL_Set()
-        mintTenpo_Max = mlngCd.Length
-        ReDim mudtTENPO_SET(mintTenpo_Max - 1)
-        For intI As Integer = 0 To mintTenpo_Max - 1
-            mudtTENPO_SET(intI).intCd = CType(mlngCd(intI), Integer)
-            mudtTENPO_SET(intI).blnTSEL = mlst.GetItemChecked(intI)
-        Next
+        mudtTENPO_SET = fncSEL().Select(Function(u) New udtTENPO_SET With {.blnTSEL = u.blnSEL, .intCd = CType(u.intCd, Integer)}).ToArray
+        mintTenpo_Max = mudtTENPO_SET.Length
     End Sub
 End Class
 
@@ -99,12 +95,8 @@ Public Class Frm部門選択
     End Sub
 
     Protected Overrides Sub subSEL_Set()
-        mintBumon_Max = mlngCd.Length
-        ReDim mudtBUMON_SET(mintBumon_Max - 1)
-        For intI As Integer = 0 To mintBumon_Max - 1
-            mudtBUMON_SET(intI).intCd = CType(mlngCd(intI), Integer)
-            mudtBUMON_SET(intI).blnBSEL = mlst.GetItemChecked(intI)
-        Next
+        mudtBUMON_SET = fncSEL().Select(Function(u) New udtBUMON_SET With {.blnBSEL = u.blnSEL, .intCd = CType(u.intCd, Integer)}).ToArray
+        mintBumon_Max = mudtBUMON_SET.Length
     End Sub
 End Class
 

@@ -61,6 +61,20 @@ Public Class 開始終了Tests
     End Sub
 
     <Fact>
+    Public Sub 画面定義が読めなければ終了する()
+        Dim strOut As String = fnc別プロセス()
+        If strOut IsNot Nothing Then
+            Assert.Contains("画面定義ファイルが読めません。", strOut)
+            Return
+        End If
+        Call subINIT(False)
+        File.WriteAllText(fncDef(), "<XmlData>", SJIS)
+        Call subStart()
+        Console.WriteLine(fncMsgBox())
+        Thread.Sleep(60000)
+    End Sub
+
+    <Fact>
     Public Sub F1終了で担当者とCSVフォルダを保存する()
         If fnc別プロセス() IsNot Nothing Then Return
         Call subINIT(False, "Xml担当者=00007", "XmlCSV_WRITE_PATHLast=/tmp/csv")
