@@ -2135,6 +2135,7 @@ Pro_End:
                             ' direct print, 3 PDF.
                             gintPrintType = 1 'Out
                             gFrnDisp.ShowDialog()
+                            gFrnDisp.Dispose()
                             gFrnDisp = Nothing
                         End If
                     End If
@@ -2159,6 +2160,7 @@ Pro_End:
                             gFrmプリント範囲.CntFP.Refresh()
 
                             gFrnDisp.ShowDialog()
+                            gFrnDisp.Dispose()
                             gFrnDisp = Nothing
 
                             '即時印刷終了メッセージ表示
@@ -2195,6 +2197,7 @@ Pro_End:
                                 gintPrintType = 3 'PDF
 
                                 gFrnDisp.ShowDialog()
+                                gFrnDisp.Dispose()
                                 gFrnDisp = Nothing
 
                             End If
@@ -2746,11 +2749,11 @@ Pro_End:
                 With gobjSiire
                     .mintKAISYA = gintIni会社
                     ' A processing store of 99999 takes the store range From to To. Any other
-                    ' setting passes the From store as both ends.
+                    ' setting passes that store as both ends, as the period totals do.
                     If gintIni処理店舗 = 99999 Then
                         .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, CType(gFrmプリント範囲.txt店舗From.Text, Integer), CType(gFrmプリント範囲.txt店舗To.Text, Integer), 0, 999999)   'データ取得用テーブルSet
                     Else
-                        .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, CType(gFrmプリント範囲.txt店舗From.Text, Integer), CType(gFrmプリント範囲.txt店舗From.Text, Integer), 0, 999999)   'データ取得用テーブルSet
+                        .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, gintIni処理店舗, gintIni処理店舗, 0, 999999)   'データ取得用テーブルSet
 
                     End If
                 End With             '発注データ取得
@@ -2763,7 +2766,7 @@ Pro_End:
                     If gintIni処理店舗 = 99999 Then
                         .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, CType(gFrmプリント範囲.txt店舗From.Text, Integer), CType(gFrmプリント範囲.txt店舗To.Text, Integer), CType(gFrmプリント範囲.txt仕入先From.Text, Integer), CType(gFrmプリント範囲.txt仕入先To.Text, Integer))   'データ取得用テーブルSet
                     Else
-                        .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, CType(gFrmプリント範囲.txt店舗From.Text, Integer), CType(gFrmプリント範囲.txt店舗From.Text, Integer), CType(gFrmプリント範囲.txt仕入先From.Text, Integer), CType(gFrmプリント範囲.txt仕入先To.Text, Integer))   'データ取得用テーブルSet
+                        .FncSIIRE_DataTable_Get_A(gdtbMain, True, False, gintIni処理店舗, gintIni処理店舗, CType(gFrmプリント範囲.txt仕入先From.Text, Integer), CType(gFrmプリント範囲.txt仕入先To.Text, Integer))   'データ取得用テーブルSet
                     End If
                 End With             '発注データ取得
             End If
@@ -3131,10 +3134,11 @@ Pro_End:
                     ' returns.
                     intDt = CType(Format(dtWork.AddDays(intI * -7), "yyyyMMdd"), Integer)
                 Case 3, 4
-                    ' Monthly: AddMonths clamps the day to the target month's length. For example,
-                    ' a base day of 31 gives day 30 in a 30-day month; the month bounds are then
-                    ' taken from that date.
-                    intDt = CType(Format(dtWork.AddMonths(intI * -1), "yyyyMMdd"), Integer)
+                    ' Monthly: period 0 takes its month bounds from the base date, each older period
+                    ' from the day before the next newer period starts (the previous closing day).
+                    ' Counting months back from the base date would skip or repeat a month when the
+                    ' base day lies past a closing day of 28 to 30.
+                    intDt = CType(Format(If(intI = 0, dtWork, CType(Format(gudtDataHani(intI - 1).intDate_S, "0000/00/00"), Date).AddDays(-1)), "yyyyMMdd"), Integer)
             End Select
 
             ' An eight-digit yyyyMMdd integer is formatted with slashes so it parses as a Date

@@ -82,6 +82,19 @@ Public Class 集計Tests
     End Sub
 
     <Fact>
+    Public Sub 締日30で月末の基準日も前１２月は月を飛ばさない()
+        If fnc別プロセス() IsNot Nothing Then Return
+        Call subINIT(False)
+        Call subData(fnc仕入("1, 20261231, 1, 100, 1, 100, 100", "1, 20261210, 1, 100, 2, 200, 200", "1, 20261115, 1, 100, 4, 400, 400") & "UPDATE SYSTM SET SIME = 30;")
+        Call fnc開始()
+        Call sub入力(Sub(d) d.txt日付From.Text = "2026/12/31")
+        Dim strCSV() As String = fncCSV(mstrCSV)
+        Assert.Contains(",2026/10/31-2026/11/30_数量,2026/10/31-2026/11/30_金額,2026/10/31-2026/11/30_原価率,2026/12/01-2026/12/30_数量,", strCSV(1))
+        Assert.Equal({"4,400,100.00", "2,200,100.00", "1,100,100.00"}, {fnc期間(strCSV(2), 2), fnc期間(strCSV(2), 1), fnc期間(strCSV(2), 0)})
+        Call sub終了()
+    End Sub
+
+    <Fact>
     Public Sub タイプ指定ごとの比率()
         If fnc別プロセス() IsNot Nothing Then Return
         Call subINIT(False)
@@ -142,6 +155,20 @@ Public Class 集計Tests
         Dim strCSV() As String = fncCSV(mstrCSV)
         Assert.Equal(3, strCSV.Length)
         Assert.StartsWith("100,東京商事,2,駅前店,", strCSV(2))
+        Call sub終了()
+    End Sub
+
+    <Fact>
+    Public Sub 処理店舗の設定でタイトルのFlag1も店舗を絞る()
+        If fnc別プロセス() IsNot Nothing Then Return
+        Call subINIT(False)
+        Call subDef("Xmlタイトル", "Dummy,,0001,000,0000,0000,0000,0000,0999,00000,0000,,000000000,0000000000000,0000000000000,0000000000,00000000,仕入先店舗別仕入推移表,,")
+        Call subINIT(True, "Xml処理店舗=2")
+        Call subData(fnc仕入("1, 20261210, 1, 100, 10, 6000, 10000", "1, 20261201, 2, 100, 2, 1500, 2000"))
+        Call fnc開始()
+        Call sub入力(Sub(d) d.txt日付From.Text = "2026/12/16")
+        Assert.Equal({"100,東京商事,2,駅前店", "200,大阪物産,2,駅前店"},
+                     fncCSV(mstrCSV).Skip(2).Select(Function(s) String.Join(",", s.Split(","c).Take(4))).ToArray)
         Call sub終了()
     End Sub
 
