@@ -16,14 +16,6 @@ Public Class 集計Tests
         Return String.Join(",", strLine.Split(","c).Skip(4 + (12 - intK) * 3).Take(3))
     End Function
 
-    '画面の入力を変える
-    Private Sub sub入力(ByVal act As Action(Of Frmプリント範囲))
-        fncUI(Function()
-                  act(gFrmプリント範囲)
-                  Return True
-              End Function)
-    End Sub
-
     <Fact>
     Public Sub 前１２月原価率のCSVを全行書く()
         If fnc別プロセス() IsNot Nothing Then Return
