@@ -20,8 +20,8 @@ Public Class clsSiire
                      " WHERE S.KAISYA = @P0 AND S.CD BETWEEN @P1 AND @P2 AND T.CD BETWEEN @P3 AND @P4"
         End If
 
-        For Each dblROW As DataRow In fncSQL_DataTable(mcnnMate, strSQL & " ORDER BY 1, 2", mintKAISYA, intSiireFrom, intSiireTo, intTenpoFrom, intTenpoTo).Rows
-            Dim objKey() As Object = {dblROW("SIIRE"), If(blnGyoutai, dblROW("GYOUTAICD"), 0), dblROW("TENPO")}
+        For Each rowData As DataRow In fncSQL_DataTable(mcnnMate, strSQL & " ORDER BY 1, 2", mintKAISYA, intSiireFrom, intSiireTo, intTenpoFrom, intTenpoTo).Rows
+            Dim objKey() As Object = {rowData("SIIRE"), If(blnGyoutai, rowData("GYOUTAICD"), 0), rowData("TENPO")}
             If dtb.Rows.Find(objKey) Is Nothing Then
                 Dim addRow As DataRow = dtb.NewRow
                 addRow("SIIRE") = objKey(0)

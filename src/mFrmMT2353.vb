@@ -163,7 +163,7 @@ Public Class mFrmMT2353
         '担当者
         glngIni担当者 = CType(gobjCommDB.Xml初期設定.Xml担当者, Long)
         '複数起動
-        gintInt複数起動 = CType(gobjCommDB.Xml初期設定.Xml複数起動, Integer)
+        gintIni複数起動 = CType(gobjCommDB.Xml初期設定.Xml複数起動, Integer)
         'オラクル接続-------------------ADD START 2010.02.10
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         'オラクル接続-------------------ADD   END 2010.02.10
@@ -1516,7 +1516,7 @@ Public Class mFrmMT2353
     '********　ＣＳＶ書込み処理　********
     '*******************************
     Private Function fncCSV_Write_Item() As Boolean
-        Dim dblROW As System.Data.DataRow   'データセット行編集用
+        Dim rowData As System.Data.DataRow   'データセット行編集用
 
         Dim blnSyori As Boolean = True
 
@@ -1543,14 +1543,14 @@ Public Class mFrmMT2353
                 .CntFP.Refresh()
 
 
-                dblROW = gdtbMain.Rows(intI)
+                rowData = gdtbMain.Rows(intI)
 
                 strData = ""
 
-                strData = strData & Format(CType(dblROW("SIIRE"), Integer), "#0") & ","
-                strData = strData & fncSiire_Nm_Get(CType(dblROW("SIIRE"), Integer)) & ","
-                strData = strData & Format(CType(dblROW("TENPO"), Integer), "#0") & ","
-                strData = strData & fncTenpo_Nm_Get(CType(dblROW("TENPO"), Integer)) & ","
+                strData = strData & Format(CType(rowData("SIIRE"), Integer), "#0") & ","
+                strData = strData & fncSiire_Nm_Get(CType(rowData("SIIRE"), Integer)) & ","
+                strData = strData & Format(CType(rowData("TENPO"), Integer), "#0") & ","
+                strData = strData & fncTenpo_Nm_Get(CType(rowData("TENPO"), Integer)) & ","
 
                 For intK = 12 To 0 Step -1
                     strFindMonth = "KOSU_" & Format(intK, "#0")
@@ -1559,9 +1559,9 @@ Public Class mFrmMT2353
                     ' Each period writes quantity, amount and ratio. The first two go through
                     ' CType to Integer, which rounds halves to even. The ratio keeps two decimals,
                     ' for example 120.5 becomes 120.50.
-                    strData = strData & Format(CType(dblROW(strFindMonth), Integer), "#0") & ","
-                    strData = strData & Format(CType(dblROW(strFind), Integer), "#0") & ","
-                    strData = strData & Format(CType(dblROW(strFindTassei), Decimal), "#0.00") & ","
+                    strData = strData & Format(CType(rowData(strFindMonth), Integer), "#0") & ","
+                    strData = strData & Format(CType(rowData(strFind), Integer), "#0") & ","
+                    strData = strData & Format(CType(rowData(strFindTassei), Decimal), "#0.00") & ","
                 Next
 
                 ' The first failed write ends the loop and returns False, so the completion
@@ -1614,7 +1614,7 @@ Pro_End:
         Dim I As Integer
 
         Dim intLoopMax As Integer
-        Dim dblROW As System.Data.DataRow
+        Dim rowData As System.Data.DataRow
 
         With gFrm集計明細
             '集計明細データテーブル件数取得
@@ -1623,9 +1623,9 @@ Pro_End:
             '集計データをgdtbMain へ
             For I = 0 To intLoopMax - 1
 
-                dblROW = .gudtOutTable_1.Rows(I)
+                rowData = .gudtOutTable_1.Rows(I)
 
-                subRowData_Syori(intMode, intType, dblROW)
+                subRowData_Syori(intMode, intType, rowData)
 
             Next
 
@@ -1640,7 +1640,7 @@ Pro_End:
         Dim rowFind As System.Data.DataRow
         '検索キー
         Dim objKey As Object() = New Object(2) {}
-        Dim strKey As Object() = New Object(0) {}
+        Dim objTotalKey As Object() = New Object(0) {}
 
         '初期処理
         gItemData.intSiire = 0
@@ -1704,9 +1704,9 @@ Pro_End:
         ' sums decDkei over every store of that supplier.
         If gintRbn3_Type = 3 Then
             '検索キー
-            strKey(0) = gItemData.intSiire
+            objTotalKey(0) = gItemData.intSiire
             '検索
-            rowFind = gdtbTotal.Rows.Find(strKey)
+            rowFind = gdtbTotal.Rows.Find(objTotalKey)
 
             If rowFind Is Nothing Then
                 Call subTotal_Insert(intMode, intType, dROW)
@@ -2092,7 +2092,7 @@ Pro_End:
     ''' </summary>
     Private Sub gFrmプリント範囲_Out(ByVal e As Integer)
 
-        Dim gFrnDisp As New mFrmRptPrint      'レポート表示
+        Dim frmRptPrint As New mFrmRptPrint      'レポート表示
         Dim intPDF_Status As Integer
         Dim frm設定 As FrmMT2353_設定
 
@@ -2134,9 +2134,9 @@ Pro_End:
                             ' gintPrintType is set before the report form is shown: 1 preview, 2
                             ' direct print, 3 PDF.
                             gintPrintType = 1 'Out
-                            gFrnDisp.ShowDialog()
-                            gFrnDisp.Dispose()
-                            gFrnDisp = Nothing
+                            frmRptPrint.ShowDialog()
+                            frmRptPrint.Dispose()
+                            frmRptPrint = Nothing
                         End If
                     End If
 
@@ -2159,9 +2159,9 @@ Pro_End:
                             ' message loop.
                             gFrmプリント範囲.CntFP.Refresh()
 
-                            gFrnDisp.ShowDialog()
-                            gFrnDisp.Dispose()
-                            gFrnDisp = Nothing
+                            frmRptPrint.ShowDialog()
+                            frmRptPrint.Dispose()
+                            frmRptPrint = Nothing
 
                             '即時印刷終了メッセージ表示
                             With gobjCommDB
@@ -2196,9 +2196,9 @@ Pro_End:
 
                                 gintPrintType = 3 'PDF
 
-                                gFrnDisp.ShowDialog()
-                                gFrnDisp.Dispose()
-                                gFrnDisp = Nothing
+                                frmRptPrint.ShowDialog()
+                                frmRptPrint.Dispose()
+                                frmRptPrint = Nothing
 
                             End If
 
@@ -2941,7 +2941,7 @@ Pro_End:
         Dim objKEY(0) As Object
 
         Dim rowFind As System.Data.DataRow
-        Dim dblROW As System.Data.DataRow
+        Dim rowData As System.Data.DataRow
 
         FncData_SET_比 = True
 
@@ -2953,125 +2953,125 @@ Pro_End:
             'データセット編集
             For intI = 0 To gdtbMain.Rows.Count - 1
 
-                dblROW = gdtbMain.Rows(intI)
+                rowData = gdtbMain.Rows(intI)
 
-                .mudtTENPO(0).mintCD = CType(dblROW("TENPO"), Integer)         '店舗コードセット
+                .mudtTENPO(0).mintCD = CType(rowData("TENPO"), Integer)         '店舗コードセット
                 If .fnc店舗_get() = True Then
                     ' Writing GYOUTAI changes the row's primary key, so this must run only after
                     ' every period has been totalled. A later Find with GYOUTAI 0 would no longer
                     ' match this row and would add a second one. If the store is not found in the
                     ' master, GYOUTAI keeps its current value.
-                    dblROW("GYOUTAI") = .mudtTENPO(0).mintGYOUTAICD
+                    rowData("GYOUTAI") = .mudtTENPO(0).mintGYOUTAICD
                 End If
 
                 ' For 構成比 the base becomes the supplier's total over all stores for the same
                 ' period. Example: a supplier total of 50000 and a store amount of 12500 give a
                 ' share of 25.
                 If gintRbn3_Type = 3 Then
-                    objKEY(0) = CType(dblROW("SIIRE"), Integer) 'キー
+                    objKEY(0) = CType(rowData("SIIRE"), Integer) 'キー
                     '取得処理
                     rowFind = gdtbTotal.Rows.Find(objKEY)
 
                     ' A supplier without a total row gets every base set to 0, so all its ratios
                     ' end as 0.
                     If rowFind Is Nothing Then
-                        dblROW("YOSAN_0") = 0
-                        dblROW("YOSAN_1") = 0
-                        dblROW("YOSAN_2") = 0
-                        dblROW("YOSAN_3") = 0
-                        dblROW("YOSAN_4") = 0
-                        dblROW("YOSAN_5") = 0
-                        dblROW("YOSAN_6") = 0
-                        dblROW("YOSAN_7") = 0
-                        dblROW("YOSAN_8") = 0
-                        dblROW("YOSAN_9") = 0
-                        dblROW("YOSAN_10") = 0
-                        dblROW("YOSAN_11") = 0
-                        dblROW("YOSAN_12") = 0
+                        rowData("YOSAN_0") = 0
+                        rowData("YOSAN_1") = 0
+                        rowData("YOSAN_2") = 0
+                        rowData("YOSAN_3") = 0
+                        rowData("YOSAN_4") = 0
+                        rowData("YOSAN_5") = 0
+                        rowData("YOSAN_6") = 0
+                        rowData("YOSAN_7") = 0
+                        rowData("YOSAN_8") = 0
+                        rowData("YOSAN_9") = 0
+                        rowData("YOSAN_10") = 0
+                        rowData("YOSAN_11") = 0
+                        rowData("YOSAN_12") = 0
                     Else
-                        dblROW("YOSAN_0") = CType(rowFind("TOTAL_0"), Decimal)
-                        dblROW("YOSAN_1") = CType(rowFind("TOTAL_1"), Decimal)
-                        dblROW("YOSAN_2") = CType(rowFind("TOTAL_2"), Decimal)
-                        dblROW("YOSAN_3") = CType(rowFind("TOTAL_3"), Decimal)
-                        dblROW("YOSAN_4") = CType(rowFind("TOTAL_4"), Decimal)
-                        dblROW("YOSAN_5") = CType(rowFind("TOTAL_5"), Decimal)
-                        dblROW("YOSAN_6") = CType(rowFind("TOTAL_6"), Decimal)
-                        dblROW("YOSAN_7") = CType(rowFind("TOTAL_7"), Decimal)
-                        dblROW("YOSAN_8") = CType(rowFind("TOTAL_8"), Decimal)
-                        dblROW("YOSAN_9") = CType(rowFind("TOTAL_9"), Decimal)
-                        dblROW("YOSAN_10") = CType(rowFind("TOTAL_10"), Decimal)
-                        dblROW("YOSAN_11") = CType(rowFind("TOTAL_11"), Decimal)
-                        dblROW("YOSAN_12") = CType(rowFind("TOTAL_12"), Decimal)
+                        rowData("YOSAN_0") = CType(rowFind("TOTAL_0"), Decimal)
+                        rowData("YOSAN_1") = CType(rowFind("TOTAL_1"), Decimal)
+                        rowData("YOSAN_2") = CType(rowFind("TOTAL_2"), Decimal)
+                        rowData("YOSAN_3") = CType(rowFind("TOTAL_3"), Decimal)
+                        rowData("YOSAN_4") = CType(rowFind("TOTAL_4"), Decimal)
+                        rowData("YOSAN_5") = CType(rowFind("TOTAL_5"), Decimal)
+                        rowData("YOSAN_6") = CType(rowFind("TOTAL_6"), Decimal)
+                        rowData("YOSAN_7") = CType(rowFind("TOTAL_7"), Decimal)
+                        rowData("YOSAN_8") = CType(rowFind("TOTAL_8"), Decimal)
+                        rowData("YOSAN_9") = CType(rowFind("TOTAL_9"), Decimal)
+                        rowData("YOSAN_10") = CType(rowFind("TOTAL_10"), Decimal)
+                        rowData("YOSAN_11") = CType(rowFind("TOTAL_11"), Decimal)
+                        rowData("YOSAN_12") = CType(rowFind("TOTAL_12"), Decimal)
                     End If
                 End If
 
                 ' Each ratio is DKEI divided by YOSAN times 100, and is 0 when either side is
                 ' below 1, so there is no division by zero. Example: DKEI 1200 and YOSAN 1000 give
                 ' 120; YOSAN 0.5 gives 0.
-                If CType(dblROW("DKEI_0"), Decimal) < 1 Or CType(dblROW("YOSAN_0"), Decimal) < 1 Then
-                    dblROW("TASSEI_0") = 0
+                If CType(rowData("DKEI_0"), Decimal) < 1 Or CType(rowData("YOSAN_0"), Decimal) < 1 Then
+                    rowData("TASSEI_0") = 0
                 Else
-                    dblROW("TASSEI_0") = (CType(dblROW("DKEI_0"), Decimal) / CType(dblROW("YOSAN_0"), Decimal)) * 100
+                    rowData("TASSEI_0") = (CType(rowData("DKEI_0"), Decimal) / CType(rowData("YOSAN_0"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_1"), Decimal) < 1 Or CType(dblROW("YOSAN_1"), Decimal) < 1 Then
-                    dblROW("TASSEI_1") = 0
+                If CType(rowData("DKEI_1"), Decimal) < 1 Or CType(rowData("YOSAN_1"), Decimal) < 1 Then
+                    rowData("TASSEI_1") = 0
                 Else
-                    dblROW("TASSEI_1") = (CType(dblROW("DKEI_1"), Decimal) / CType(dblROW("YOSAN_1"), Decimal)) * 100
+                    rowData("TASSEI_1") = (CType(rowData("DKEI_1"), Decimal) / CType(rowData("YOSAN_1"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_2"), Decimal) < 1 Or CType(dblROW("YOSAN_2"), Decimal) < 1 Then
-                    dblROW("TASSEI_2") = 0
+                If CType(rowData("DKEI_2"), Decimal) < 1 Or CType(rowData("YOSAN_2"), Decimal) < 1 Then
+                    rowData("TASSEI_2") = 0
                 Else
-                    dblROW("TASSEI_2") = (CType(dblROW("DKEI_2"), Decimal) / CType(dblROW("YOSAN_2"), Decimal)) * 100
+                    rowData("TASSEI_2") = (CType(rowData("DKEI_2"), Decimal) / CType(rowData("YOSAN_2"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_3"), Decimal) < 1 Or CType(dblROW("YOSAN_3"), Decimal) < 1 Then
-                    dblROW("TASSEI_3") = 0
+                If CType(rowData("DKEI_3"), Decimal) < 1 Or CType(rowData("YOSAN_3"), Decimal) < 1 Then
+                    rowData("TASSEI_3") = 0
                 Else
-                    dblROW("TASSEI_3") = (CType(dblROW("DKEI_3"), Decimal) / CType(dblROW("YOSAN_3"), Decimal)) * 100
+                    rowData("TASSEI_3") = (CType(rowData("DKEI_3"), Decimal) / CType(rowData("YOSAN_3"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_4"), Decimal) < 1 Or CType(dblROW("YOSAN_4"), Decimal) < 1 Then
-                    dblROW("TASSEI_4") = 0
+                If CType(rowData("DKEI_4"), Decimal) < 1 Or CType(rowData("YOSAN_4"), Decimal) < 1 Then
+                    rowData("TASSEI_4") = 0
                 Else
-                    dblROW("TASSEI_4") = (CType(dblROW("DKEI_4"), Decimal) / CType(dblROW("YOSAN_4"), Decimal)) * 100
+                    rowData("TASSEI_4") = (CType(rowData("DKEI_4"), Decimal) / CType(rowData("YOSAN_4"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_5"), Decimal) < 1 Or CType(dblROW("YOSAN_5"), Decimal) < 1 Then
-                    dblROW("TASSEI_5") = 0
+                If CType(rowData("DKEI_5"), Decimal) < 1 Or CType(rowData("YOSAN_5"), Decimal) < 1 Then
+                    rowData("TASSEI_5") = 0
                 Else
-                    dblROW("TASSEI_5") = (CType(dblROW("DKEI_5"), Decimal) / CType(dblROW("YOSAN_5"), Decimal)) * 100
+                    rowData("TASSEI_5") = (CType(rowData("DKEI_5"), Decimal) / CType(rowData("YOSAN_5"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_6"), Decimal) < 1 Or CType(dblROW("YOSAN_6"), Decimal) < 1 Then
-                    dblROW("TASSEI_6") = 0
+                If CType(rowData("DKEI_6"), Decimal) < 1 Or CType(rowData("YOSAN_6"), Decimal) < 1 Then
+                    rowData("TASSEI_6") = 0
                 Else
-                    dblROW("TASSEI_6") = (CType(dblROW("DKEI_6"), Decimal) / CType(dblROW("YOSAN_6"), Decimal)) * 100
+                    rowData("TASSEI_6") = (CType(rowData("DKEI_6"), Decimal) / CType(rowData("YOSAN_6"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_7"), Decimal) < 1 Or CType(dblROW("YOSAN_7"), Decimal) < 1 Then
-                    dblROW("TASSEI_7") = 0
+                If CType(rowData("DKEI_7"), Decimal) < 1 Or CType(rowData("YOSAN_7"), Decimal) < 1 Then
+                    rowData("TASSEI_7") = 0
                 Else
-                    dblROW("TASSEI_7") = (CType(dblROW("DKEI_7"), Decimal) / CType(dblROW("YOSAN_7"), Decimal)) * 100
+                    rowData("TASSEI_7") = (CType(rowData("DKEI_7"), Decimal) / CType(rowData("YOSAN_7"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_8"), Decimal) < 1 Or CType(dblROW("YOSAN_8"), Decimal) < 1 Then
-                    dblROW("TASSEI_8") = 0
+                If CType(rowData("DKEI_8"), Decimal) < 1 Or CType(rowData("YOSAN_8"), Decimal) < 1 Then
+                    rowData("TASSEI_8") = 0
                 Else
-                    dblROW("TASSEI_8") = (CType(dblROW("DKEI_8"), Decimal) / CType(dblROW("YOSAN_8"), Decimal)) * 100
+                    rowData("TASSEI_8") = (CType(rowData("DKEI_8"), Decimal) / CType(rowData("YOSAN_8"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_9"), Decimal) < 1 Or CType(dblROW("YOSAN_9"), Decimal) < 1 Then
-                    dblROW("TASSEI_9") = 0
+                If CType(rowData("DKEI_9"), Decimal) < 1 Or CType(rowData("YOSAN_9"), Decimal) < 1 Then
+                    rowData("TASSEI_9") = 0
                 Else
-                    dblROW("TASSEI_9") = (CType(dblROW("DKEI_9"), Decimal) / CType(dblROW("YOSAN_9"), Decimal)) * 100
+                    rowData("TASSEI_9") = (CType(rowData("DKEI_9"), Decimal) / CType(rowData("YOSAN_9"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_10"), Decimal) < 1 Or CType(dblROW("YOSAN_10"), Decimal) < 1 Then
-                    dblROW("TASSEI_10") = 0
+                If CType(rowData("DKEI_10"), Decimal) < 1 Or CType(rowData("YOSAN_10"), Decimal) < 1 Then
+                    rowData("TASSEI_10") = 0
                 Else
-                    dblROW("TASSEI_10") = (CType(dblROW("DKEI_10"), Decimal) / CType(dblROW("YOSAN_10"), Decimal)) * 100
+                    rowData("TASSEI_10") = (CType(rowData("DKEI_10"), Decimal) / CType(rowData("YOSAN_10"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_11"), Decimal) < 1 Or CType(dblROW("YOSAN_11"), Decimal) < 1 Then
-                    dblROW("TASSEI_11") = 0
+                If CType(rowData("DKEI_11"), Decimal) < 1 Or CType(rowData("YOSAN_11"), Decimal) < 1 Then
+                    rowData("TASSEI_11") = 0
                 Else
-                    dblROW("TASSEI_11") = (CType(dblROW("DKEI_11"), Decimal) / CType(dblROW("YOSAN_11"), Decimal)) * 100
+                    rowData("TASSEI_11") = (CType(rowData("DKEI_11"), Decimal) / CType(rowData("YOSAN_11"), Decimal)) * 100
                 End If
-                If CType(dblROW("DKEI_12"), Decimal) < 1 Or CType(dblROW("YOSAN_12"), Decimal) < 1 Then
-                    dblROW("TASSEI_12") = 0
+                If CType(rowData("DKEI_12"), Decimal) < 1 Or CType(rowData("YOSAN_12"), Decimal) < 1 Then
+                    rowData("TASSEI_12") = 0
                 Else
-                    dblROW("TASSEI_12") = (CType(dblROW("DKEI_12"), Decimal) / CType(dblROW("YOSAN_12"), Decimal)) * 100
+                    rowData("TASSEI_12") = (CType(rowData("DKEI_12"), Decimal) / CType(rowData("YOSAN_12"), Decimal)) * 100
                 End If
 
 

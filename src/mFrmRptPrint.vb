@@ -128,21 +128,21 @@ Public Class mFrmRptPrint
             End If
             If intI >= gdtbMain.Rows.Count Then Exit For
 
-            Dim dblROW As DataRow = gdtbMain.Rows(intI)
-            Dim rowSNAME As DataRow = gdtbSNAME.Rows.Find(dblROW("GYOUTAI"))
+            Dim rowData As DataRow = gdtbMain.Rows(intI)
+            Dim rowSNAME As DataRow = gdtbSNAME.Rows.Find(rowData("GYOUTAI"))
             sngY = 116 + (intI Mod mintBLOCK_Max) * 42
-            Call subText(lstItem, 20, sngY, dblROW("SIIRE").ToString)
-            Call subText(lstItem, 70, sngY, Strings.Left(fncSiire_Nm_Get(CType(dblROW("SIIRE"), Integer)), 16))
-            Call subText(lstItem, 20, sngY + 12, dblROW("TENPO").ToString)
-            Call subText(lstItem, 70, sngY + 12, Strings.Left(fncTenpo_Nm_Get(CType(dblROW("TENPO"), Integer)), 16))
+            Call subText(lstItem, 20, sngY, rowData("SIIRE").ToString)
+            Call subText(lstItem, 70, sngY, Strings.Left(fncSiire_Nm_Get(CType(rowData("SIIRE"), Integer)), 16))
+            Call subText(lstItem, 20, sngY + 12, rowData("TENPO").ToString)
+            Call subText(lstItem, 70, sngY + 12, Strings.Left(fncTenpo_Nm_Get(CType(rowData("TENPO"), Integer)), 16))
             If rowSNAME IsNot Nothing Then Call subText(lstItem, 70, sngY + 24, Strings.Left(rowSNAME("NM").ToString.TrimEnd, 16))
             Call subText(lstItem, 250, sngY, gudt帳票ヘッダー項目Data(1).mstrHeaderNm15)
             Call subText(lstItem, 250, sngY + 12, gudt帳票ヘッダー項目Data(1).mstrHeaderNm17)
             Call subText(lstItem, 250, sngY + 24, strRatio)
             For intK As Integer = 12 To 0 Step -1
-                Call subText(lstItem, fncColX(intK), sngY, Format(CType(dblROW("KOSU_" & intK), Integer), "#,##0"), True)
-                Call subText(lstItem, fncColX(intK), sngY + 12, Format(CType(dblROW("DKEI_" & intK), Integer), "#,##0"), True)
-                Call subText(lstItem, fncColX(intK), sngY + 24, Format(CType(dblROW("TASSEI_" & intK), Decimal), "#,##0.00"), True)
+                Call subText(lstItem, fncColX(intK), sngY, Format(CType(rowData("KOSU_" & intK), Integer), "#,##0"), True)
+                Call subText(lstItem, fncColX(intK), sngY + 12, Format(CType(rowData("DKEI_" & intK), Integer), "#,##0"), True)
+                Call subText(lstItem, fncColX(intK), sngY + 24, Format(CType(rowData("TASSEI_" & intK), Decimal), "#,##0.00"), True)
             Next
             Call subLine(lstItem, sngY + 38)
         Next
