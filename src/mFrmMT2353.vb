@@ -155,11 +155,11 @@ Public Class mFrmMT2353
         '店舗
         gintIni店舗 = CType(gobjCommDB.Xml初期設定.Xml店舗, Integer)
         '名称
-        gstrIni名称 = CType(gobjCommDB.Xml初期設定.Xml名称, String)
+        gstrIni名称 = gobjCommDB.Xml初期設定.Xml名称
         '端末
         gintIni端末 = CType(gobjCommDB.Xml初期設定.Xml端末, Integer)
         '端末名称
-        gstrIni端末名称 = CType(gobjCommDB.Xml初期設定.Xml端末名称, String)
+        gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         '担当者
         glngIni担当者 = CType(gobjCommDB.Xml初期設定.Xml担当者, Long)
         '複数起動
@@ -216,7 +216,7 @@ Public Class mFrmMT2353
         gintIni処理店舗 = CType(gobjCommDB.Xml初期設定.Xml処理店舗, Integer)
 
         'プリンター
-        gstrIniプリンター = CType(gobjCommDB.Xml初期設定.Xmlプリンター, String)
+        gstrIniプリンター = gobjCommDB.Xml初期設定.Xmlプリンター
         '-------------------- ADD  End　2010.8.20
 
         gintIni週開始曜日 = CType(gobjCommDB.Xml初期設定.Xml週開始曜日, Integer)
@@ -1301,7 +1301,6 @@ Public Class mFrmMT2353
     '************　ＣＳＶ書出し処理　************
     '***************************************
     Private Sub subＣＳＶ書出処理()
-        Dim strFileName As String
         Dim intStatus As Integer
 
         With gobjCommDB
@@ -1333,7 +1332,6 @@ Public Class mFrmMT2353
         '保存ｗｉｎｄｏｗ表示
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         ' Only status 0 writes the file. Statuses 1 and 2 and any other value show messages 21, 22
@@ -2611,7 +2609,6 @@ Pro_End:
     End Sub
 #Region "PDF書込み処理"
     Private Function subPDFFile_Out() As Integer
-        Dim strFileName As String
         Dim intStatus As Integer
 
 
@@ -2632,7 +2629,6 @@ Pro_End:
         'ｗｉｎｄｏｗ表示
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         ' The status is returned to the caller, which opens the report for PDF output only on 0.
