@@ -1,5 +1,5 @@
 ''' <summary>
-''' 帳票: F5 表示, F6 即印字, F7 ＰＤＦ (jobs 2-4).
+''' 帳票: F5 表示, F6 即印字, F7 ＰＤＦ.
 ''' </summary>
 Public Class 帳票Tests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' プリント範囲指定画面 (job 1 layout, jobs 6-8, input errors, free selection).
+''' プリント範囲指定画面: layout, 設定, 担当者, 中止, input errors, free selection.
 ''' </summary>
 Public Class 画面Tests
 

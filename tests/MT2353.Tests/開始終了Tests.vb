@@ -1,5 +1,5 @@
 ''' <summary>
-''' 開始と終了 (job 1, job 9).
+''' 開始と終了.
 ''' </summary>
 Public Class 開始終了Tests
 

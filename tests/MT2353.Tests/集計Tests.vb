@@ -1,5 +1,5 @@
 ''' <summary>
-''' 集計 (jobs 2-5 rest on it), checked through F8 ＣＳＶ: periods, ratios, conditions.
+''' 集計, checked through F8 ＣＳＶ: periods, ratios, conditions.
 ''' </summary>
 Public Class 集計Tests
 
