@@ -454,12 +454,12 @@ Public Class mFrmMT2353
 
         '-----------------------------------------------------------------------------------------------------
         'コマンドライン取得　１：処理タイプ
-        If gudtCommandData(1).mstrConnand = "" Then
+        If gudtCommandData(1).mstrCommand = "" Then
             ' An empty processing type means 0. Val reads leading digits only, so "3abc" gives 3
             ' and non-numeric text gives 0.
             gint処理タイプ = 0
         Else
-            gint処理タイプ = CType(Val(gudtCommandData(1).mstrConnand), Integer)
+            gint処理タイプ = CType(Val(gudtCommandData(1).mstrCommand), Integer)
         End If
 
     End Sub
@@ -1024,15 +1024,15 @@ Public Class mFrmMT2353
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)     '処理タイプ
+                    gudtCommandData(1).mstrCommand = strData(0)     '処理タイプ
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)     '未定
+                    gudtCommandData(2).mstrCommand = strData(1)     '未定
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)     '未定
+                    gudtCommandData(3).mstrCommand = strData(2)     '未定
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)     '未定
+                    gudtCommandData(4).mstrCommand = strData(3)     '未定
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)     '未定
+                    gudtCommandData(5).mstrCommand = strData(4)     '未定
             End Select
         Next
 

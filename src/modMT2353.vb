@@ -146,7 +146,7 @@ Public Module modMT2353
     End Structure
 
     Public Structure udtCommandData
-        Dim mstrConnand As String
+        Dim mstrCommand As String
     End Structure
 
     ''' <summary>
